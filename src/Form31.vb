@@ -796,7 +796,7 @@ Public Class Form31
                 Application.DoEvents()
                 If _Wybrano_XLS = True Then
                     oo()
-                    JK_Module_Towary.Wczytaj_XLS()
+                    JK_Module_Towary.Wczytaj_XLS(pOpenFileDialog.FileName)
                 Else
                     Dim Plik As System.IO.StreamReader = New System.IO.StreamReader(pOpenFileDialog.FileName, TextEncoding_temp)
                     file_temp = Plik.ReadToEnd

@@ -8,7 +8,7 @@ Imports JK_Bibliotekax_4.Module_JK_Funkcje
 Imports JK_Bibliotekax_4.JK_Rejestry
 Imports System.Data.OleDb
 
-Module JK_Module_Towary
+Public Module JK_Module_Towary
 
     Public x As JK_Bibliotekax_4.JKDGV_Class
     Public x_Kolumny_Class As New JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class
