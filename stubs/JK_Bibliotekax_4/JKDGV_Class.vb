@@ -29,7 +29,7 @@ Public Class JKDGV_Class
             Public DGV_Display_Format As String = ""
             Public DGV_CellAlignment As DataGridViewContentAlignment = DataGridViewContentAlignment.NotSet
             Public SQL_DataColumn_Typ_Danych As SQL_DataColumn_Typ_Danych_Enum = SQL_DataColumn_Typ_Danych_Enum.Tekst
-            ' The row object's field (Nothing for the grid's own columns) and the DataTable column type.
+            ' The row object's field (Nothing for the grid's own columns) and its type (without Nullable).
             Friend _Pole As FieldInfo
             Friend _Typ As Type
 
@@ -42,6 +42,12 @@ Public Class JKDGV_Class
                     .HeaderText = If(SQL_DataColumn_Alias = "Column_CheckBox", "", DGV_ColumnHeaderText)
                     .ReadOnly = DGV_TylkoDoOdczytu
                 End With
+                ' Mono's AutoSize header height ignores line breaks ("12" & vbNewLine & "ID" shows "12"
+                ' only), so the height is set for the shown header with the most lines.
+                Dim _Linie = DGV.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible) _
+                    .Select(Function(c) c.HeaderText.Split(CChar(vbLf)).Length).DefaultIfEmpty(1).Max
+                DGV.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.EnableResizing
+                DGV.ColumnHeadersHeight = _Linie * DGV.Font.Height + 10
             End Sub
         End Class
 
@@ -136,6 +142,8 @@ Public Class JKDGV_Class
 
         ' The grid's own columns, bound by name.
         _DGV.AutoGenerateColumns = False
+        ' Mono paints no cell text in rows lower than the font height + 5 (the program's grid has 16).
+        _DGV.RowTemplate.Height = Math.Max(_DGV.RowTemplate.Height, _DGV.Font.Height + 5)
         _DGV.DataSource = Nothing
         _DGV.Columns.Clear()
         For Each _Kol In _Kolumny.Kolumny
@@ -152,9 +160,11 @@ Public Class JKDGV_Class
 
         AddHandler _DGV.CellMouseClick, AddressOf DGV_CellMouseClick
         AddHandler _DGV.ColumnHeaderMouseClick, AddressOf DGV_ColumnHeaderMouseClick
-        AddHandler _DGV.CellParsing, AddressOf DGV_CellParsing
         AddHandler _DGV.DataError, Sub(s, e) e.ThrowException = False
-        AddHandler _CheckBox_Edycja.CheckedChanged, Sub() Ustaw_Tryb_Edycji()
+        ' Cells are edited only while CheckBox_Edycja is Checked. Mono starts an edit on a keystroke
+        ' even in EditProgrammatically mode, so the edit is refused in CellBeginEdit instead.
+        _DGV.EditMode = DataGridViewEditMode.EditOnKeystrokeOrF2
+        AddHandler _DGV.CellBeginEdit, Sub(s, e) e.Cancel = Not _CheckBox_Edycja.Checked
         AddHandler _TextBox.TextChanged, Sub() If _CheckBox_AutoSzukanie.Checked Then Filtruj()
         AddHandler Button_Filtruj.Click, Sub() Filtruj()
         AddHandler Button_FiltrujKasuj.Click, Sub()
@@ -166,7 +176,6 @@ Public Class JKDGV_Class
         Menu_Buduj()
         _DGV.ContextMenuStrip = _Menu
 
-        Ustaw_Tryb_Edycji()
         Odswiez_DGV(True, Dane)
     End Sub
 
@@ -228,9 +237,11 @@ Public Class JKDGV_Class
             Next
         End If
 
+        ' Field columns are of type Object: the grid hands typed text over as it is (Mono raises no
+        ' CellParsing) and ColumnChanging turns it into the field's type.
         Dim _Tabela As New DataTable
         For Each _Kol In _Kolumny.Kolumny
-            _Tabela.Columns.Add(_Kol.SQL_DataColumn_Alias, _Kol._Typ)
+            _Tabela.Columns.Add(_Kol.SQL_DataColumn_Alias, If(_Kol._Pole Is Nothing, _Kol._Typ, GetType(Object)))
         Next
         Dim _Nr As Integer = 0
         If _Dane IsNot Nothing Then
@@ -247,6 +258,7 @@ Public Class JKDGV_Class
             Next
         End If
         _Tabela.AcceptChanges()
+        AddHandler _Tabela.ColumnChanging, AddressOf Tabela_ColumnChanging
         AddHandler _Tabela.ColumnChanged, AddressOf Tabela_ColumnChanged
 
         ' A new view keeps the grid's sort.
@@ -309,12 +321,6 @@ Public Class JKDGV_Class
         Next
     End Sub
 
-    ''' <summary>Cells can be edited only while CheckBox_Edycja is Checked (and the column is not read-only).</summary>
-    Private Sub Ustaw_Tryb_Edycji()
-        If Not _CheckBox_Edycja.Checked Then _DGV.EndEdit()
-        _DGV.EditMode = If(_CheckBox_Edycja.Checked, DataGridViewEditMode.EditOnKeystrokeOrF2, DataGridViewEditMode.EditProgrammatically)
-    End Sub
-
     ''' <summary>One checkable item per column that is not blocked (show/hide), then "Tylko odczyt danych".</summary>
     Private Sub Menu_Buduj()
         _Menu.Items.Clear()
@@ -353,17 +359,21 @@ Public Class JKDGV_Class
         Ustaw_EnabledAfterCheck()
     End Sub
 
-    ''' <summary>Typed text becomes a value of the column's type (an Object column: of the cell's current value's type).</summary>
-    Private Sub DGV_CellParsing(sender As Object, e As DataGridViewCellParsingEventArgs)
-        Dim _Stara = _DGV(e.ColumnIndex, e.RowIndex).Value
-        Dim _Typ = _Widok.Table.Columns(_DGV.Columns(e.ColumnIndex).DataPropertyName).DataType
-        If _Typ Is GetType(Object) Then _Typ = If(_Stara Is Nothing OrElse IsDBNull(_Stara), GetType(String), _Stara.GetType)
+    ''' <summary>
+    ''' A value put into a field column (e.g. the text typed in a cell) becomes a value of the field's
+    ''' type (an Object field: of its current value's type); when it cannot, the cell keeps its value.
+    ''' </summary>
+    Private Sub Tabela_ColumnChanging(sender As Object, e As DataColumnChangeEventArgs)
+        Dim _Kol = _Kolumny.Kolumna(e.Column.ColumnName)
+        If _Kol Is Nothing OrElse _Kol._Pole Is Nothing Then Exit Sub
+        Dim _Stara = e.Row(e.Column)
+        Dim _Typ = _Kol._Pole.FieldType
+        If _Typ Is GetType(Object) AndAlso Not IsDBNull(_Stara) Then _Typ = _Stara.GetType
         Try
-            e.Value = If(Konwertuj(e.Value, _Typ), DBNull.Value)
+            e.ProposedValue = If(Konwertuj(e.ProposedValue, _Typ), DBNull.Value)
         Catch
-            e.Value = _Stara       ' not convertible: the cell keeps its value
+            e.ProposedValue = _Stara
         End Try
-        e.ParsingApplied = True
     End Sub
 
     ''' <summary>A changed cell is written into the field of the object(s) with the row's GUID.</summary>

@@ -70,10 +70,18 @@ Public Class JK_ComboBox
 
     Public Event LostFocus_ComboBox(sender As Object, e As EventArgs)
 
-    Public Sub New()
-        ' The program gives its controls a see-through background.
-        SetStyle(ControlStyles.SupportsTransparentBackColor, True)
-    End Sub
+    ''' <summary>
+    ''' The program gives its controls a see-through background, which the list's edit box can't
+    ''' show: such a colour keeps the list's own background.
+    ''' </summary>
+    Public Overrides Property BackColor As Color
+        Get
+            Return MyBase.BackColor
+        End Get
+        Set(value As Color)
+            If value.A = 255 Then MyBase.BackColor = value
+        End Set
+    End Property
 
     Public Property Czy_Wartosc_Wymagana As Boolean
     Public Property Text_Typ_Email As Boolean
