@@ -24,7 +24,7 @@ CREATE TABLE cdn.TraElemAtr (TEA_TEAId serial PRIMARY KEY, TEA_TrEId int NOT NUL
 
 INSERT INTO cdn.DefAtrybuty (DeA_Kod, DeA_Nazwa, DeA_Format, DeA_CzyPrzenosicNaDostawy) VALUES
  ('LOT', 'Numer partii', 1, 1), ('TERMIN WAŻNOŚCI', 'Termin ważności', 4, 1), ('WERSJA', 'Wersja', 3, 0),
- ('DOSTAWA', 'Numer dostawy', 2, 0), ('KOLOR', 'Kolor', 1, 0);
+ ('DOSTAWA', 'Numer dostawy', 2, 0), ('NR.SERII', 'Numer serii', 1, 0);
 INSERT INTO cdn.DefAtrElem (DAE_DeAId, DAE_Wartosc) VALUES (3, 'A'), (3, 'B'), (3, 'C');
 INSERT INTO cdn.TwrGrupy VALUES (1, -16, 'GŁÓWNA', 'Grupa główna'), (2, -17, 'USŁUGI', 'Usługi');
 INSERT INTO cdn.Towary (Twr_Stawka, Twr_Nazwa, Twr_KodDostawcy, Twr_NumerKat, Twr_Kod, Twr_TwGGIDNumer, Twr_EAN, Twr_JM) VALUES
