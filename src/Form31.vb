@@ -547,6 +547,8 @@ Public Class Form31
         ___Pozycje_Obiekt_Wlasny_Class = New Pozycje_Obiekt_Wlasny_Class
 
         Wczytaj_PLIK()
+        ' A failed decode sets the container to Nothing; it becomes an empty list again.
+        If IsNothing(___Pozycje_Obiekt_Wlasny_Class) Then ___Pozycje_Obiekt_Wlasny_Class = New Pozycje_Obiekt_Wlasny_Class
 
         If Not IsNothing(___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny) Then
             For ___ix_Wiersz As Integer = 0 To ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny.Length - 1
@@ -669,11 +671,12 @@ Public Class Form31
                             Dim _JK_ComboBox_Wartosc As JK_ComboBox = DirectCast(Panel1.Controls(_ix_cntrl + 1), JK_ComboBox)
                             Dim _JK_ComboBox_Shema As JK_ComboBox = DirectCast(Panel1.Controls(_ix_cntrl + 2), JK_ComboBox)
                             ' SelectedValue of both combos must be a public field name on the row
-                            ' class.
+                            ' class. A date target is known by its field's type, so an empty one
+                            ' is filled too.
                             Dim _Temp_Wartosc = _Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class.GetType.GetField(_JK_ComboBox_Wartosc.SelectedValue).GetValue(_Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class)
                             If TypeOf _Temp_Wartosc Is Date Then
                                 _Temp_Wartosc = Format(_Temp_Wartosc, "yyyy-MM-dd")
-                            ElseIf _Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class.GetType.GetField(_JK_ComboBox_Shema.SelectedValue).GetValue(_Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class).GetType.Name = "DateTime" Then
+                            ElseIf _Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class.GetType.GetField(_JK_ComboBox_Shema.SelectedValue).FieldType Is GetType(Date?) Then
                                 _Temp_Wartosc = CDate(_Temp_Wartosc)
                             End If
                             _Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class.GetType.GetField(_JK_ComboBox_Shema.SelectedValue).SetValue(_Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class, _Temp_Wartosc)

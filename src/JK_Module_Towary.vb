@@ -653,24 +653,24 @@ Public Module JK_Module_Towary
     End Sub
     ''' <summary>
     ''' Saves a control's value under the control's name, for the company selected in
-    ''' TSCB_Wielofirmowosc.
+    ''' TSCB_Wielofirmowosc, with the type Ustaw_Dane_Opcji_Dzialan reads back.
     ''' </summary>
     Private Sub Zapisz_Ustawienia(sender As System.Object, e As System.EventArgs)
         If TypeOf sender Is JK_Bibliotekax_4.JK_TextBox Then
-            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, "" & sender.text, Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Operator_Domyslny)
+            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, "" & sender.text, Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Ustawienia_XLS)
         ElseIf TypeOf sender Is JK_Bibliotekax_4.JK_ComboBox Or TypeOf sender Is ComboBox Then
             ' Combos save their displayed text, not their ValueMember value.
-            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, "" & sender.text, Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Operator_Domyslny)
+            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, "" & sender.text, Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Ustawienia_XLS)
         ElseIf TypeOf sender Is JK_Bibliotekax_4.JK_DateTime Then
             Dim JK_DateTime As JK_Bibliotekax_4.JK_DateTime = CType(sender, JK_Bibliotekax_4.JK_DateTime)
             ' A date is written both to the registry and to the per-company setting, always as
             ' yyyy-MM-dd.
             Rejestr_Zapisz(sender.Name, Format(JK_DateTime.Value, "yyyy-MM-dd"), False)
-            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, Format(JK_DateTime.Value, "yyyy-MM-dd"), Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Operator_Domyslny)
+            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, Format(JK_DateTime.Value, "yyyy-MM-dd"), Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Ustawienia_XLS)
         ElseIf TypeOf sender Is JK_Bibliotekax_4.JK_CheckBox Then
             Dim JK_CheckBox As JK_Bibliotekax_4.JK_CheckBox = CType(sender, JK_Bibliotekax_4.JK_CheckBox)
             ' Checkbox state is stored as "1" or "0".
-            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, IIf(JK_CheckBox.Checked, "1", "0"), Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Operator_Domyslny)
+            JK_CFG_Parametr_Zapisz_Wartosc(sender.name, IIf(JK_CheckBox.Checked, "1", "0"), Form31.TSCB_Wielofirmowosc.SelectedItem.value, , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Ustawienia_XLS)
         End If
 
     End Sub

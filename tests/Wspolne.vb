@@ -93,16 +93,40 @@ Public Module Wspolne
             ElseIf TypeOf _Okno Is Form_Opcje AndAlso Ustawienia_Zmien IsNot Nothing Then
                 Ustawienia_Zmien(_Okno)
                 Ustawienia_Zmien = Nothing
-            ElseIf _Okno.GetType.Name = "FileDialogForm" Then
-                Dim _Nazwa As Control = _Okno.Controls.Find("fileNameComboBox", True).FirstOrDefault
+            ElseIf TypeOf _Okno.AcceptButton Is Button AndAlso _Okno.Controls.OfType(Of ComboBox).Any(Function(c) c.Text = pOpenFileDialog.FileName) Then
+                ' The file dialog: the file name is typed and opened, or the dialog is cancelled.
                 If Plik_Do_Wybrania Is Nothing Then
-                    _Okno.Close()
+                    CType(_Okno.CancelButton, Button).PerformClick()
                 Else
-                    _Nazwa.Text = Plik_Do_Wybrania
-                    CType(_Okno.Controls.Find("openSaveButton", True).First, Button).PerformClick()
+                    _Okno.Controls.OfType(Of ComboBox).First(Function(c) c.Text = pOpenFileDialog.FileName).Text = Plik_Do_Wybrania
+                    CType(_Okno.AcceptButton, Button).PerformClick()
                 End If
             End If
         Next
     End Sub
+
+End Module
+
+Public Module Wspolne_Siatka
+
+    ''' <summary>
+    ''' A left click on a grid cell, or on a column header when Wiersz is -1.
+    ''' </summary>
+    Public Sub Kliknij(Kolumna As String, Wiersz As Integer)
+        Dim _Argumenty As New DataGridViewCellMouseEventArgs(Form31.DGV_Towary.Columns(Kolumna).Index, Wiersz, 1, 1, New MouseEventArgs(MouseButtons.Left, 1, 1, 1, 0))
+        Dim _Metoda As String = If(Wiersz < 0, "OnColumnHeaderMouseClick", "OnCellMouseClick")
+        GetType(DataGridView).GetMethod(_Metoda, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Form31.DGV_Towary, {_Argumenty})
+    End Sub
+
+    ''' <summary>
+    ''' The user leaves a control, which raises its LostFocus.
+    ''' </summary>
+    Public Sub Opusc(Kontrolka As Control)
+        GetType(Control).GetMethod("OnLostFocus", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(Kontrolka, {EventArgs.Empty})
+    End Sub
+
+    Public Function Wiersze() As JK_Module_Towary.Pozycje_Obiekt_Wlasny_Class.Pozycja_Obiekt_Wlasny_Class()
+        Return If(___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny, {})
+    End Function
 
 End Module

@@ -1,6 +1,5 @@
 ' Part of the stand-in for the maker's library JK_Bibliotekax_4 (not to be had): the grid helper that
 ' shows an array of row objects in a DataGridView, with ticks, a text filter, column menu and editing.
-Imports System.ComponentModel
 Imports System.Reflection
 
 Public Class JKDGV_Class
@@ -132,11 +131,6 @@ Public Class JKDGV_Class
                 .DGV_TylkoDoOdczytu = _Atr.DGV_TylkoDoOdczytu, .DGV_WrapMode = _Atr.DGV_WrapMode,
                 .DGV_Display_Format = If(_Atr.DGV_Display_Format, ""), .DGV_CellAlignment = _Atr.DGV_CellAlignment,
                 ._Pole = _Pole, ._Typ = _Typ}
-            If _Typ Is GetType(Date) Then
-                _Kol.SQL_DataColumn_Typ_Danych = Kolumny_Class.Kolumna_Class.SQL_DataColumn_Typ_Danych_Enum.Data
-            ElseIf _Typ.IsPrimitive OrElse _Typ Is GetType(Decimal) Then
-                _Kol.SQL_DataColumn_Typ_Danych = Kolumny_Class.Kolumna_Class.SQL_DataColumn_Typ_Danych_Enum.Liczba
-            End If
             _Kolumny.Kolumny.Add(_Kol)
         Next
 
@@ -263,11 +257,7 @@ Public Class JKDGV_Class
 
         ' A new view keeps the grid's sort.
         Dim _Sort = If(_Widok Is Nothing, "", _Widok.Sort)
-        _Widok = New DataView(_Tabela) With {.AllowNew = False}
-        Try
-            _Widok.Sort = _Sort
-        Catch
-        End Try
+        _Widok = New DataView(_Tabela) With {.AllowNew = False, .Sort = _Sort}
         _DGV.DataSource = _Widok
         Filtruj()
     End Sub
