@@ -70,6 +70,11 @@ Public Class JK_ComboBox
 
     Public Event LostFocus_ComboBox(sender As Object, e As EventArgs)
 
+    Public Sub New()
+        ' Each list keeps its own position, also when two lists share one data source.
+        BindingContext = New BindingContext
+    End Sub
+
     ''' <summary>
     ''' The program gives its controls a see-through background, which the list's edit box can't
     ''' show: such a colour keeps the list's own background.
