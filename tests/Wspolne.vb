@@ -10,9 +10,7 @@ End Class
 Public Class Program_Start
     Public Sub New()
         Skrypt_Bazy("reset")
-        Using _Klucz = Microsoft.Win32.Registry.CurrentUser.OpenSubKey("Software\JK", True)
-            If _Klucz IsNot Nothing Then _Klucz.DeleteSubKeyTree(Application.ProductName, False)
-        End Using
+        Microsoft.Win32.Registry.CurrentUser.DeleteSubKeyTree("Software\JK", False)
         Na_Watku_UI(Sub() Form31.Show())
     End Sub
 End Class
