@@ -185,17 +185,18 @@ Public Class JKDGV_Class
     End Property
 
     Public Sub Ukryj_Kolumne(_Alias As String)
-        Dim _Kol = _Kolumny.Kolumna(_Alias)
-        If _Kol Is Nothing Then Exit Sub
-        _Kol.DGV_Widoczna = False
-        _Kol.Zastosuj(_DGV)
+        Ustaw_Widocznosc(_Alias, False)
     End Sub
 
     ''' <summary>A blocked column stays hidden.</summary>
     Public Sub Pokaz_Kolumne(_Alias As String)
+        Ustaw_Widocznosc(_Alias, True)
+    End Sub
+
+    Private Sub Ustaw_Widocznosc(_Alias As String, Widoczna As Boolean)
         Dim _Kol = _Kolumny.Kolumna(_Alias)
         If _Kol Is Nothing Then Exit Sub
-        _Kol.DGV_Widoczna = True
+        _Kol.DGV_Widoczna = Widoczna
         _Kol.Zastosuj(_DGV)
     End Sub
 
