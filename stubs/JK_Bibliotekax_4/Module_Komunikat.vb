@@ -57,7 +57,7 @@ Public Module Module_Status
             _Okno_Statusu.Controls.Add(_Lista)
             _Okno_Statusu.Controls.Add(_Ostatni)
         End If
-        Dim _Kod As String = If(Tekst.Length >= 2 AndAlso Tekst(0) = "#"c AndAlso "SZCP".Contains(Tekst(1)), Tekst.Substring(0, 2), "")
+        Dim _Kod As String = Kod_Koloru(Tekst)
         If _Kod = "#C" Then
             Form_Status_Status_Blad = True
             _Lista.Visible = True
@@ -72,15 +72,16 @@ Public Module Module_Status
     Private Sub Rysuj_Linie(sender As Object, e As DrawItemEventArgs)
         If e.Index < 0 Then Exit Sub
         Dim _Tekst As String = _Lista.Items(e.Index)
-        Dim _Kolor As Color = Color.Black
-        If _Tekst.StartsWith("#S") Then _Kolor = Color.Blue
-        If _Tekst.StartsWith("#Z") Then _Kolor = Color.Green
-        If _Tekst.StartsWith("#C") Then _Kolor = Color.Red
-        If _Tekst.StartsWith("#P") Then _Kolor = Color.Gray
-        If _Tekst.Length >= 2 AndAlso _Tekst(0) = "#"c AndAlso "SZCP".Contains(_Tekst(1)) Then _Tekst = _Tekst.Substring(2)
+        Dim _Kod As String = Kod_Koloru(_Tekst)
+        Dim _Kolor As Color = If(_Kod = "", Color.Black, {Color.Blue, Color.Green, Color.Red, Color.Gray}("SZCP".IndexOf(_Kod(1))))
         e.DrawBackground()
-        TextRenderer.DrawText(e.Graphics, _Tekst, e.Font, e.Bounds, _Kolor, TextFormatFlags.Left)
+        TextRenderer.DrawText(e.Graphics, _Tekst.Substring(_Kod.Length), e.Font, e.Bounds, _Kolor, TextFormatFlags.Left)
     End Sub
+
+    ' The leading colour code of a line (#S, #Z, #C or #P), or "".
+    Private Function Kod_Koloru(Tekst As String) As String
+        Return If(Tekst.Length >= 2 AndAlso Tekst(0) = "#"c AndAlso "SZCP".Contains(Tekst(1)), Tekst.Substring(0, 2), "")
+    End Function
 
     ''' <summary>
     ''' Written only while debugging.
