@@ -49,7 +49,7 @@ Public Class ArkuszTests
                 Assert.Equal(0, Form31.DGV_Towary.Rows.Count)
 
                 Otworz_Plik("bez_arkusza.xlsx")
-                Assert.Contains("Arkusz2$", Komunikaty(0))
+                Assert.Contains("Nie znaleziono arkusza 'Arkusz2'", Komunikaty(0))
                 Assert.Empty(Wiersze())
 
                 Otworz_Plik(Nothing)

@@ -44,7 +44,7 @@ Public Class OleDbDataAdapter
         Using _Strumien As New FileStream(_Cmd.Polaczenie.Plik, FileMode.Open, FileAccess.Read, FileShare.ReadWrite),
               _Czytnik As ExcelDataReader.IExcelDataReader = ExcelDataReader.ExcelReaderFactory.CreateReader(_Strumien)
             Do Until String.Equals(_Czytnik.Name, _Arkusz, StringComparison.OrdinalIgnoreCase)
-                If Not _Czytnik.NextResult() Then Throw New InvalidOperationException("The Microsoft Access database engine could not find the object '" & _Arkusz & "$'. Make sure the object exists and that you spell its name and the path name correctly.")
+                If Not _Czytnik.NextResult() Then Throw New InvalidOperationException("Nie znaleziono arkusza '" & _Arkusz & "' w pliku " & Path.GetFileName(_Cmd.Polaczenie.Plik) & ".")
             Loop
             Dim _Kolumny As DataColumn() = Nothing, _Ile As Integer = 0
             While _Czytnik.Read()
