@@ -189,7 +189,7 @@ Public Class Form31
                         ' All checked rows must share one warehouse, because each document pair
                         ' has a single source warehouse. Blank warehouse values never cause a
                         ' conflict. The first non-blank one sets _Magazyn.
-                        If _Magazyn.Trim <> "" And _Magazyn.Trim <> ___Pozycja_Obiekt_Wlasny_Class.Magazyn.Trim Then
+                        If _Magazyn.Trim <> "" And ___Pozycja_Obiekt_Wlasny_Class.Magazyn.Trim <> "" And _Magazyn.Trim <> ___Pozycja_Obiekt_Wlasny_Class.Magazyn.Trim Then
                             Module_Komunikat.JK_Komunikat(1, 20, , "||Zaznaczono różne magazyny!||Przerywam generowanie dokumentów!")
                             If _PoloczonoOK = True Then
                                 Wylogowanie()
@@ -918,10 +918,10 @@ Public Class Form31
 
             Else
                 ' The goods table is joined to CDN.TwrEan, so one item with several EAN rows shows
-                ' up more than once here. Even a unique code can land in this branch. Only JM is
-                ' taken from the first match in this case. TowarID, Nazwa and Data_Dokumentu keep
-                ' whatever the file gave them.
-                If Towary_DataView.Count > 1 Then
+                ' up more than once here; items are therefore counted by Twr_TwrID. When several
+                ' items match, only JM is taken from the first match. TowarID, Nazwa and
+                ' Data_Dokumentu keep whatever the file gave them.
+                If Towary_DataView.ToTable(True, "Twr_TwrID").Rows.Count > 1 Then
                     Dim _sb_Zdublowane_dane As New Text.StringBuilder
                     For Each _row As DataRowView In Towary_DataView
                         _sb_Zdublowane_dane.Append(_row("Twr_Kod") & ", ")
@@ -938,7 +938,7 @@ Public Class Form31
                 Else
 
                     ___Pozycja_Obiekt_Wlasny_Class = _pTowary.Pozycje_Obiekt_Wlasny(_ix)
-                    ' TowarID is set only on a single match. The skip-existing filter shows rows
+                    ' TowarID is set only when one item matches. The skip-existing filter shows rows
                     ' with TowarID <= 0.
                     ___Pozycja_Obiekt_Wlasny_Class.TowarID = Towary_DataView(0)("Twr_TwrID") & ""
                     'Podstawiam nazwę towaru z optimy
@@ -1081,6 +1081,7 @@ Public Class Form31
                                     KompresujZdjecia = False
                                     new_sciezka = _sciezka_do_foto
                                     Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                    _Zalaczniki_Folder.Close()
                                 ElseIf KompresujZdjecia = True And _Licencja_WersjaNr >= 1 Then
 
                                     If RadioButton_Wymiary = True Then
@@ -1104,12 +1105,14 @@ Public Class Form31
                                             ' with "_" before the file name.
                                             new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                             Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                             JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
                                         Else
                                             Form_Status_Dodaj_Opis("#P     Pomijam plik zdjęcia " & _sciezka_do_foto & _nazwa_foto & " wielkość pliku:" & newImage_coFotka1.Width & " na " & newImage_coFotka1.Height)
                                             newImage_coFotka1.Dispose()
                                             new_sciezka = _sciezka_do_foto
                                             Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                         End If
 
                                     End If
@@ -1130,11 +1133,13 @@ Public Class Form31
                                             JK_Kompresuj_Zdjecie(_sciezka_do_foto, _nazwa_foto, _Folder_tymczasowy_foto1, _ile_B, NumericUpDown_WielkoscwBajtach, NumericUpDown_Postep_Kompresji)
                                             new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                             Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                             JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
                                         Else
                                             Form_Status_Dodaj_Opis("#P     Pomijam plik zdjęcia " & _sciezka_do_foto & _nazwa_foto & " wielkość pliku:" & _ile_B)
                                             new_sciezka = _sciezka_do_foto
                                             Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                         End If
 
                                     End If
@@ -1142,10 +1147,12 @@ Public Class Form31
                                 Else
                                     new_sciezka = _sciezka_do_foto
                                     Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                    _Zalaczniki_Folder.Close()
                                 End If
                             Else
                                 new_sciezka = _sciezka_do_foto
                                 Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                _Zalaczniki_Folder.Close()
                             End If
 
                             Dim _Zalacznik_Sesja As Object = JK_OPT_Login.CreateSession
@@ -1245,6 +1252,7 @@ Public Class Form31
                                     KompresujZdjecia = False
                                     new_sciezka = _sciezka_do_foto
                                     Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                    _Zalaczniki_Folder.Close()
 
                                 ElseIf KompresujZdjecia = True And _Licencja_WersjaNr >= 1 Then
 
@@ -1263,6 +1271,7 @@ Public Class Form31
                                             newImage_coFotka1.Dispose()
                                             new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                             Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                             JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
 
                                         Else
@@ -1270,6 +1279,7 @@ Public Class Form31
                                             newImage_coFotka1.Dispose()
                                             new_sciezka = _sciezka_do_foto
                                             Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                         End If
                                     End If
 
@@ -1286,22 +1296,26 @@ Public Class Form31
                                             JK_Kompresuj_Zdjecie(_sciezka_do_foto, _nazwa_foto, _Folder_tymczasowy_foto1, _ile_B, NumericUpDown_WielkoscwBajtach, NumericUpDown_Postep_Kompresji)
                                             new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                             Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                             JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
                                         Else
                                             Form_Status_Dodaj_Opis("#P     Pomijam plik zdjęcia " & _sciezka_do_foto & _nazwa_foto & " wielkość pliku:" & _ile_B)
                                             new_sciezka = _sciezka_do_foto
                                             Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                            _Zalaczniki_Folder.Close()
                                         End If
 
                                     End If
                                 Else
                                     new_sciezka = _sciezka_do_foto
                                     Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                    _Zalaczniki_Folder.Close()
                                 End If
 
                             Else
                                 new_sciezka = _sciezka_do_foto
                                 Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                _Zalaczniki_Folder.Close()
                             End If
 
                             Dim _Zalacznik_Sesja As Object = JK_OPT_Login.CreateSession
@@ -1380,7 +1394,9 @@ Public Class Form31
                                 Form_Status_Dodaj_Opis("#C      Kompresja zdjęć jest dostępna od wersji PLUS 1. Ty posiadasz wersję STANDARD." & vbCrLf & "Wyłączam kompresję zdjęć!")
                                 JK_CFG.JK_CFG_Parametr_Zapisz_Wartosc("JK_Form_KomprsjaZdjec_", "0", , , , , , , , JK_Struktury.MyApp_CFG_Parametry_Class.MyApp_CFG_Parametry_Enum_Typ.Ustawienia_XLS)
                                 KompresujZdjecia = False
+                                new_sciezka = _sciezka_do_foto
                                 Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                _Zalaczniki_Folder.Close()
 
                             ElseIf KompresujZdjecia = True And _Licencja_WersjaNr >= 1 Then
 
@@ -1399,6 +1415,7 @@ Public Class Form31
                                         newImage_coFotka1.Dispose()
                                         new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                         Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                        _Zalaczniki_Folder.Close()
                                         JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
 
                                     Else
@@ -1406,6 +1423,7 @@ Public Class Form31
                                         newImage_coFotka1.Dispose()
                                         new_sciezka = _sciezka_do_foto
                                         Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                        _Zalaczniki_Folder.Close()
                                     End If
                                 End If
 
@@ -1422,11 +1440,13 @@ Public Class Form31
                                         JK_Kompresuj_Zdjecie(_sciezka_do_foto, _nazwa_foto, _Folder_tymczasowy_foto1, _ile_B, NumericUpDown_WielkoscwBajtach, NumericUpDown_Postep_Kompresji)
                                         new_sciezka = _Folder_tymczasowy_foto1 & "_"
                                         Dim _Zalaczniki_Folder As New FileStream(_Folder_tymczasowy_foto1 & "_" & _nazwa_foto, FileMode.Open)
+                                        _Zalaczniki_Folder.Close()
                                         JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
                                     Else
                                         Form_Status_Dodaj_Opis("#P     Pomijam plik zdjęcia " & _sciezka_do_foto & _nazwa_foto & " wielkość pliku:" & _ile_B)
                                         new_sciezka = _sciezka_do_foto
                                         Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                        _Zalaczniki_Folder.Close()
                                     End If
 
                                 End If
@@ -1434,11 +1454,13 @@ Public Class Form31
                             Else
                                 new_sciezka = _sciezka_do_foto
                                 Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                                _Zalaczniki_Folder.Close()
                             End If
 
                         Else
                             new_sciezka = _sciezka_do_foto
                             Dim _Zalaczniki_Folder As New FileStream(_sciezka_do_foto & _nazwa_foto, FileMode.Open)
+                            _Zalaczniki_Folder.Close()
                         End If
 
                         Dim _Zalacznik_Sesja As Object = JK_OPT_Login.CreateSession

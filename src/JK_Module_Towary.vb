@@ -26,7 +26,8 @@ Public Module JK_Module_Towary
 
     ''' <summary>
     ''' Growable list of sheet rows, kept as an array. Items are found by their GUID, which AddNew
-    ''' guarantees is not empty.
+    ''' guarantees is not empty. The look-ups give a list never filled an empty array (upper bound
+    ''' -1), so there is no empty slot to read.
     ''' </summary>
     Public Class Pozycje_Obiekt_Wlasny_Class
 
@@ -59,7 +60,7 @@ Public Module JK_Module_Towary
         ''' </summary>
         Public Function Oddaj_Pozycja_Obiekt_Wlasny_By_GUID(GUID As Guid) As Pozycja_Obiekt_Wlasny_Class
             Dim zwrot As Pozycja_Obiekt_Wlasny_Class = Nothing
-            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(0)
+            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(-1)
             Dim x As Pozycja_Obiekt_Wlasny_Class = Array.Find(Pozycje_Obiekt_Wlasny, Function(s) s.GUID = GUID)
             zwrot = x
             Return zwrot
@@ -69,7 +70,7 @@ Public Module JK_Module_Towary
         ''' </summary>
         Public Function Pozycja_Obiekt_Wlasny_Oddaj_By_GUID_ret_Index(GUID As Guid) As Integer
             Dim zwrot As Integer = -1
-            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(0)
+            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(-1)
             Dim _Index As Integer
             For _Index = 0 To Pozycje_Obiekt_Wlasny.Length - 1
                 If Pozycje_Obiekt_Wlasny(_Index).GUID = GUID Then
@@ -84,7 +85,7 @@ Public Module JK_Module_Towary
         ''' changes.
         ''' </summary>
         Public Sub Pozycja_Obiekt_Wlasny_Aktualizuj_By_GUID(GUID As Guid, _Pozycja_Obiekt_Wlasny As Pozycja_Obiekt_Wlasny_Class)
-            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(0)
+            If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(-1)
             Dim _Index As Integer
             For _Index = 0 To Pozycje_Obiekt_Wlasny.Length - 1
                 If Pozycje_Obiekt_Wlasny(_Index).GUID = GUID Then
@@ -267,14 +268,16 @@ Public Module JK_Module_Towary
                 objConn.Open()
                 Dim objCmd As OleDbCommand = New OleDbCommand(strSQL, objConn)
                 Dim objAdapter1 As OleDbDataAdapter = New OleDbDataAdapter(objCmd)
-                objAdapter1.Fill(data_temp)
-
-                ' data_temp is a disconnected copy, so the file connection is released before any
-                ' row is decoded.
-                objAdapter1.Dispose()
-                objCmd.Dispose()
-                objConn.Close()
-                objConn.Dispose()
+                Try
+                    objAdapter1.Fill(data_temp)
+                Finally
+                    ' data_temp is a disconnected copy, so the file connection is released before
+                    ' any row is decoded, and also when Fill throws.
+                    objAdapter1.Dispose()
+                    objCmd.Dispose()
+                    objConn.Close()
+                    objConn.Dispose()
+                End Try
 
                 Dim _Dictionary As New Dictionary(Of String, String)
 
@@ -642,7 +645,7 @@ Public Module JK_Module_Towary
             Rejestr_Text = Rejestr_Text & "^" & ccb.Name
 
         ElseIf ccb.Checked = False And InStr(Rejestr_Text, ccb.Name, CompareMethod.Binary) > 0 Then  'Jeżeli checkbox nie jest zaznaczony i jest na liście nazwy tego checkboxą
-            Rejestr_Text = Rejestr_Text.Replace(ccb.Name, "").Replace(" ", "").Replace("^^", "")
+            Rejestr_Text = Rejestr_Text.Replace(ccb.Name, "").Replace(" ", "").Replace("^^", "^")
 
         End If
         Rejestr_Text = Rejestr_Text.Trim()
@@ -706,7 +709,7 @@ Public Module JK_Module_Towary
             x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Format",,,, , , , __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
             x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Format", __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
 
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Typ",,, False)
+            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , , __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha",, False)
             x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Cecha", __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha")
             x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Kod",,,, , , , , , False)
             x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Kod", _Atr_Kod & vbNewLine & "Kod")

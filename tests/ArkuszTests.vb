@@ -55,6 +55,10 @@ Public Class ArkuszTests
                 Otworz_Plik(Nothing)
                 Assert.Empty(Komunikaty)
                 Assert.Empty(Wiersze())
+                ' Looking up a row in the empty list finds none and leaves it empty.
+                Assert.Null(___Pozycje_Obiekt_Wlasny_Class.Oddaj_Pozycja_Obiekt_Wlasny_By_GUID(Guid.NewGuid))
+                Assert.Equal(-1, ___Pozycje_Obiekt_Wlasny_Class.Pozycja_Obiekt_Wlasny_Oddaj_By_GUID_ret_Index(Guid.NewGuid))
+                Assert.Equal(0, ___Pozycje_Obiekt_Wlasny_Class.Lenght)
             End Sub)
     End Sub
 
@@ -74,14 +78,15 @@ Public Class ArkuszTests
     End Sub
 
     <Fact>
-    Public Sub Towar_O_Dwoch_EAN_Daje_Komunikat_O_Dublu()
+    Public Sub Towar_O_Dwoch_EAN_Jest_Jednym_Towarem()
         Na_Watku_UI(
             Sub()
                 Otworz_Plik("dubel.xlsx")
-                Assert.Contains("Znalazłem więcej niż jeden pasujący towar!", Komunikaty.Single)
+                Assert.Empty(Komunikaty)
                 Dim _Mleko = Wiersze()(1)
-                Assert.Equal(0, _Mleko.TowarID)
-                Assert.Equal("szt", _Mleko.JM)
+                Assert.Equal(4, _Mleko.TowarID)
+                Assert.Equal({"Mleko 2%", "szt"}, {_Mleko.Nazwa, _Mleko.JM})
+                Assert.Equal(#11/20/2026#, _Mleko.Data_Dokumentu.Value)
                 Assert.Equal(1, Wiersze()(0).TowarID)
             End Sub)
     End Sub

@@ -71,6 +71,13 @@ Public Class DokumentyTests
                 Assert.Contains(_Status, Function(l) l.StartsWith("#CBłąd! ") And l.Contains("NIEMA"))
                 Assert.Equal(_Przed, Liczba("SELECT count(*) FROM cdn.TraNag"))
                 Assert.Null(JK_OPT_Login)
+
+                ' A blank warehouse differs from none: one pair in the filled one.
+                Dim _Ostatni As Integer = Liczba("SELECT max(Trn_TrNID) FROM cdn.TraNag")
+                Generuj("pusty_magazyn.xlsx", 100, 0)
+                Assert.Empty(Komunikaty)
+                Dim _Magazyny = Tabela_Zapytanie(Connection_Baza, "SELECT Trn_MagZrdId FROM cdn.TraNag WHERE Trn_TrNID > @Id", "@Id", _Ostatni)
+                Assert.Equal({1, 1}, _Magazyny.Rows.Cast(Of DataRow).Select(Function(d) CInt(d(0))))
             End Sub)
     End Sub
 

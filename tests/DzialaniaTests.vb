@@ -71,14 +71,14 @@ Public Class DzialaniaTests
                 Assert.True(Form_Status_Status_Blad)
                 Assert.Equal({#11/20/2026#, #4/5/2027#, #6/7/2027#}, Wiersze().Skip(2).Select(Function(w) w.Data_Dokumentu.Value))
 
-                ' Into a column the sheet never filled: the second item matched no single good.
-                ArkuszTests.Otworz_Plik("dubel.xlsx")
+                ' Into a column the sheet never filled: the second item matched no good.
+                ArkuszTests.Otworz_Plik("nieznany.xlsx")
                 Kliknij("Column_CheckBox", 1)
                 CType(Panel("JK_CheckBox_KopiujDane"), JK_CheckBox).Checked = True
-                Panel("JK_KopiujDane_Z").Text = "LOT Wartość"
+                Panel("JK_KopiujDane_Z").Text = "Kod towaru"
                 Panel("JK_KopiujDane_Do").Text = "Nazwa"
                 Form31.Button_WykonajDzialania.PerformClick()
-                Assert.Equal("L-9", Wiersze()(1).Nazwa)
+                Assert.Equal("NIEMA", Wiersze()(1).Nazwa)
             End Sub)
     End Sub
 
