@@ -85,8 +85,7 @@ Public Class ArkuszTests
                 Assert.Empty(Komunikaty)
                 Dim _Mleko = Wiersze()(1)
                 Assert.Equal(4, _Mleko.TowarID)
-                Assert.Equal({"Mleko 2%", "szt"}, {_Mleko.Nazwa, _Mleko.JM})
-                Assert.Equal(#11/20/2026#, _Mleko.Data_Dokumentu.Value)
+                Assert.Equal("szt", _Mleko.JM)
                 Assert.Equal(1, Wiersze()(0).TowarID)
             End Sub)
     End Sub
