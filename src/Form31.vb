@@ -4,7 +4,7 @@ Imports System.IO
 Public Class Form31
     Inherits JK_Bibliotekax_4.Form_Pusta
     ''' <summary>
-    ''' While True, the Checked_Event handler returns at once. Form2_Load and the company change set
+    ''' While True, the Checked_Event handler returns at once. Form31_Load and the company change set
     ''' it around code-driven control updates.
     ''' </summary>
     Dim _load As Boolean = True
@@ -72,7 +72,7 @@ Public Class Form31
         AddHandler TSCB_Wielofirmowosc.SelectedIndexChanged, AddressOf TSCB_WielofirmowoscSelectedIndexChanged
     End Sub
 
-    Private Sub Form2_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub Form31_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         _Czy_Wersja_Demo = _Czy_Wersja_Demo
         _Licencja_WersjaNr = _Licencja_WersjaNr
         JK_OPT_Wielofirmowosc(Me)
@@ -1508,7 +1508,7 @@ Public Class Form31
         End Try
     End Sub
 
-    Private Sub JK_CheckBox_Pomijaj_W_Optimie_Load(ByVal e As System.EventArgs) Handles JK_CheckBox_Pomijaj_W_Optimie.Checked_Event
+    Private Sub JK_CheckBox_Pomijaj_W_Optimie_Checked_Event(ByVal e As System.EventArgs) Handles JK_CheckBox_Pomijaj_W_Optimie.Checked_Event
         ' _load is True while controls are filled by code, so setting Checked then does not
         ' refilter the grid.
         If _load Then Exit Sub
