@@ -93,8 +93,8 @@ Public Class Form31
         Ustaw_Dzialania(9)
         Ustaw_Dzialania(10)
 
-        ' Ustaw_Grid runs with _load False. It must run before ukryjAtrybuty, which calls x, and x
-        ' is created in Ustaw_Grid.
+        ' Ustaw_Grid runs with _load False. It must run before ukryjAtrybuty, which calls
+        ' JKDGV_Towary, and JKDGV_Towary is created in Ustaw_Grid.
         _load = False
 
         Ustaw_Grid()
@@ -126,10 +126,10 @@ Public Class Form31
 
     Private Sub ukryjAtrybuty()
         For _ix_Col_Name As Integer = 1 To 20
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Atr_" & _ix_Col_Name & "_Definicja", False, , , , , "BRAK", , True)
-            x.Ukryj_Kolumne("Atr_" & _ix_Col_Name & "_Definicja")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Atr_" & _ix_Col_Name & "_Wartosc", False, , , , , "BRAK", , True)
-            x.Ukryj_Kolumne("Atr_" & _ix_Col_Name & "_Wartosc")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Atr_" & _ix_Col_Name & "_Definicja", False, , , , , "BRAK", , True)
+            JKDGV_Towary.Ukryj_Kolumne("Atr_" & _ix_Col_Name & "_Definicja")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Atr_" & _ix_Col_Name & "_Wartosc", False, , , , , "BRAK", , True)
+            JKDGV_Towary.Ukryj_Kolumne("Atr_" & _ix_Col_Name & "_Wartosc")
 
         Next
     End Sub
@@ -140,20 +140,20 @@ Public Class Form31
         ' so the grid starts with no rows.
         ReDim ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny(0)
         ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny(0) = New Pozycje_Obiekt_Wlasny_Class.Pozycja_Obiekt_Wlasny_Class
-        x = New JK_Bibliotekax_4.JKDGV_Class(DGV_Towary, x_Kolumny_Class, CheckBox_EditOnGrid, Button_Towary_Filtruj, _
+        JKDGV_Towary = New JK_Bibliotekax_4.JKDGV_Class(DGV_Towary, JKDGV_Towary_Kolumny_Class, CheckBox_EditOnGrid, Button_Towary_Filtruj, _
             Button_Towary_FiltrujKasuj, TextBox2, New CheckBox With {.Name = "CheckBox_AutoSzukanie", .Checked = True}, _
            Button_Odswiez, True, Nothing, Nothing, Nothing, Nothing, Nothing, JKDGV_Class.DataSource_Type_Enum.Pozycje_Obiektu_Wlasnego, Nothing, _
             "", "", "", False, -1, Nothing, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
         ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny = New Pozycje_Obiekt_Wlasny_Class.Pozycja_Obiekt_Wlasny_Class() {}
 
-        x_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Nazwa", , , False, , , , , , , JKDGV_Class.Kolumny_Class.Kolumna_Class.SQL_DataColumn_Typ_Danych_Enum.Tekst)
-        x_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Column_ID_AutoIncrement", False)
-        x_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "GUID", False)
+        JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Nazwa", , , False, , , , , , , JKDGV_Class.Kolumny_Class.Kolumna_Class.SQL_DataColumn_Typ_Danych_Enum.Tekst)
+        JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "Column_ID_AutoIncrement", False)
+        JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(DGV_Towary, "GUID", False)
 
-        x.Ukryj_Menu_Tylko_Odczyt_Danych()
-        x.Dodaj_Control_Do_EnabledAfterCheck(Button_Zapisz)
-        x.Dodaj_Control_Do_EnabledAfterCheck(Button_WykonajDzialania)
-        x.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
+        JKDGV_Towary.Ukryj_Menu_Tylko_Odczyt_Danych()
+        JKDGV_Towary.Dodaj_Control_Do_EnabledAfterCheck(Button_Zapisz)
+        JKDGV_Towary.Dodaj_Control_Do_EnabledAfterCheck(Button_WykonajDzialania)
+        JKDGV_Towary.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
 
     End Sub
 
@@ -179,7 +179,7 @@ Public Class Form31
             Dim _Ktory As Integer = 0
             If _PoloczonoOK = True Then
                 Try
-                    Dim _dict_Checked As Dictionary(Of Integer, JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) = x.GetChecked_Dictionary
+                    Dim _dict_Checked As Dictionary(Of Integer, JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) = JKDGV_Towary.GetChecked_Dictionary
                     TSL_Status.Visible = True
 
                     'Sprawdzam magazyn
@@ -527,8 +527,8 @@ Public Class Form31
                     JK_Komunikacja_Zapisz_Zmiany_Licencja_Ile_Pozycji_DEMO(1, _Ktory)
                 End If
 
-                If Not IsNothing(x) Then
-                    x.Odswiez_DGV(False, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
+                If Not IsNothing(JKDGV_Towary) Then
+                    JKDGV_Towary.Odswiez_DGV(False, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
                 End If
 
             End If
@@ -553,8 +553,8 @@ Public Class Form31
         If Not IsNothing(___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny) Then
             For ___ix_Wiersz As Integer = 0 To ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny.Length - 1
                 Dim ___Pozycja_Obiekt_Wlasny_Class_Wiersz = ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny(___ix_Wiersz)
-                For ___ix_Kolumny As Integer = 0 To x_Kolumny_Class.Kolumny.Count - 1
-                    Dim ___kolumna = x_Kolumny_Class.Kolumny(___ix_Kolumny)
+                For ___ix_Kolumny As Integer = 0 To JKDGV_Towary_Kolumny_Class.Kolumny.Count - 1
+                    Dim ___kolumna = JKDGV_Towary_Kolumny_Class.Kolumny(___ix_Kolumny)
 
 
                     ' Headers of "BRAK" are skipped, so those Atr fields stay at their defaults.
@@ -603,8 +603,8 @@ Public Class Form31
         End If
 
         JK_Reduktor_Pamieci.JK_Redukuj_Pamiec()
-        If Not IsNothing(x) Then
-            x.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
+        If Not IsNothing(JKDGV_Towary) Then
+            JKDGV_Towary.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
         End If
 
     End Sub
@@ -619,7 +619,7 @@ Public Class Form31
         Application.DoEvents()
         Form_Status_Opis_Ukryj_Liste()
 
-        Dim _dict_Checked As Dictionary(Of Integer, JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) = x.GetChecked_Dictionary
+        Dim _dict_Checked As Dictionary(Of Integer, JKDGV_Class.JK_Dictionary_DataGridViewRow.DataGridViewRow_DataRow_Class) = JKDGV_Towary.GetChecked_Dictionary
 
         For Each _DGV_Selected In _dict_Checked
             Dim _Temp_Pozycje_Obiekt_Wlasny_Class_Pozycja_Obiekt_Wlasny_Class As Pozycje_Obiekt_Wlasny_Class.Pozycja_Obiekt_Wlasny_Class = ___Pozycje_Obiekt_Wlasny_Class.Oddaj_Pozycja_Obiekt_Wlasny_By_GUID(_DGV_Selected.Value.Column_Guid_Value)
@@ -698,8 +698,8 @@ Public Class Form31
 
         Next
 
-        If Not IsNothing(x) Then
-            x.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
+        If Not IsNothing(JKDGV_Towary) Then
+            JKDGV_Towary.Odswiez_DGV(True, ___Pozycje_Obiekt_Wlasny_Class.Pozycje_Obiekt_Wlasny)
         End If
 
         ' This is reached even when some rows failed, since each row has its own Catch.
@@ -1512,17 +1512,17 @@ Public Class Form31
         ' _load is True while controls are filled by code, so setting Checked then does not
         ' refilter the grid.
         If _load Then Exit Sub
-        If Not IsNothing(x) Then
+        If Not IsNothing(JKDGV_Towary) Then
             If JK_CheckBox_Pomijaj_W_Optimie.Checked = True Then
                 ' With this filter the grid shows only rows that Dekodowanie_Dokumentu did not
                 ' match to an item.
-                x.DataSource_Where = " TowarID <= 0 "
+                JKDGV_Towary.DataSource_Where = " TowarID <= 0 "
             Else
-                x.DataSource_Where = ""
+                JKDGV_Towary.DataSource_Where = ""
             End If
 
             ' The grid reloads from its current data source with the new filter.
-            x.Odswiez_DGV(False, Nothing)
+            JKDGV_Towary.Odswiez_DGV(False, Nothing)
         End If
     End Sub
 

@@ -10,8 +10,8 @@ Imports System.Data.OleDb
 
 Public Module JK_Module_Towary
 
-    Public x As JK_Bibliotekax_4.JKDGV_Class
-    Public x_Kolumny_Class As New JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class
+    Public JKDGV_Towary As JK_Bibliotekax_4.JKDGV_Class
+    Public JKDGV_Towary_Kolumny_Class As New JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class
     ''' <summary>
     ''' Replaced by a new list on every load, and set to Nothing when decoding fails. Callers must
     ''' check for Nothing before using it.
@@ -553,7 +553,7 @@ Public Module JK_Module_Towary
         Dim JestCosDoKopiowaniaZakres As Boolean = False
 
         Dim JestCosDoKopiowania As Boolean = False
-        For Each kol As JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class.Kolumna_Class In x_Kolumny_Class.Kolumny
+        For Each kol As JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class.Kolumna_Class In JKDGV_Towary_Kolumny_Class.Kolumny
             If kol.DGV_Zablokuj_Pokazanie_Kolumny = False Then
                 ' And binds tighter than Or. A column is offered when its alias contains "Atr" and
                 ' "_Wartosc" but none of "_Nazwa", "_Kod", "_ID", "_Cecha", "_Format", or when the
@@ -686,16 +686,16 @@ Public Module JK_Module_Towary
         If _Atr_Kod = "BRAK" Then
             ' With no attribute assigned, all six columns of this position are hidden and marked
             ' "BRAK".
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_ID",,,, , , "BRAK")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Format",,,, , , "BRAK")
-            x.Ukryj_Kolumne("Atr" & _Atr_LP & "_Cecha")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , "BRAK")
-            x.Ukryj_Kolumne("Atr" & _Atr_LP & "_Kod")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Kod",,,, , , "BRAK")
-            x.Ukryj_Kolumne("Atr" & _Atr_LP & "_Nazwa")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Nazwa",,,, , , "BRAK")
-            x.Ukryj_Kolumne("Atr" & _Atr_LP & "_Wartosc")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Wartosc",,,,,,,, True)
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_ID",,,, , , "BRAK")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Format",,,, , , "BRAK")
+            JKDGV_Towary.Ukryj_Kolumne("Atr" & _Atr_LP & "_Cecha")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , "BRAK")
+            JKDGV_Towary.Ukryj_Kolumne("Atr" & _Atr_LP & "_Kod")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Kod",,,, , , "BRAK")
+            JKDGV_Towary.Ukryj_Kolumne("Atr" & _Atr_LP & "_Nazwa")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Nazwa",,,, , , "BRAK")
+            JKDGV_Towary.Ukryj_Kolumne("Atr" & _Atr_LP & "_Wartosc")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Wartosc",,,,,,,, True)
 
             Return ""
         End If
@@ -704,20 +704,20 @@ Public Module JK_Module_Towary
         If __DataTable.Rows.Count > 0 Then
             ' Headers carry the database value above a label. Example: an attribute with id 12
             ' gets the header "12", a line break, then "ID".
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_ID",,,, , , , __DataTable.Rows(0).Item("DeA_DeAId") & vbNewLine & "ID")
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_ID", __DataTable.Rows(0).Item("DeA_DeAId") & vbNewLine & "ID")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Format",,,, , , , __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Format", __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_ID",,,, , , , __DataTable.Rows(0).Item("DeA_DeAId") & vbNewLine & "ID")
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_ID", __DataTable.Rows(0).Item("DeA_DeAId") & vbNewLine & "ID")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Format",,,, , , , __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Format", __DataTable.Rows(0).Item("DeA_Format") & vbNewLine & "Typ")
 
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , , __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha",, False)
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Cecha", __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Kod",,,, , , , , , False)
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Kod", _Atr_Kod & vbNewLine & "Kod")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Nazwa",,,, , , , , , False)
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Nazwa", _Atr_Kod & vbNewLine & "Nazwa")
-            x_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Wartosc",,,, , , , , , False)
-            x.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Wartosc", _Atr_Kod & vbNewLine & "Wartość")
-            x.Pokaz_Kolumne("Atr" & _Atr_LP & "_Wartosc")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Cecha",,,, , , , __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha",, False)
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Cecha", __DataTable.Rows(0).Item("DeA_CzyPrzenosicNaDostawy") & vbNewLine & "Cecha")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Kod",,,, , , , , , False)
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Kod", _Atr_Kod & vbNewLine & "Kod")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Nazwa",,,, , , , , , False)
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Nazwa", _Atr_Kod & vbNewLine & "Nazwa")
+            JKDGV_Towary_Kolumny_Class.Zmien_Parametry_Kolumny(Form31.DGV_Towary, "Atr" & _Atr_LP & "_Wartosc",,,, , , , , , False)
+            JKDGV_Towary.Ustaw_HeaderText_Kolumny("Atr" & _Atr_LP & "_Wartosc", _Atr_Kod & vbNewLine & "Wartość")
+            JKDGV_Towary.Pokaz_Kolumne("Atr" & _Atr_LP & "_Wartosc")
             ' The pair maps an Excel header equal to the attribute code onto the tag "AtrN_Nazwa".
             ' Wczytaj___XLS then stores that column's cells in AtrN_Wartosc. Example: code "KOLOR"
             ' at position 3 gives "^KOLOR~Atr3_Nazwa".

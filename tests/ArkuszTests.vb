@@ -97,19 +97,19 @@ Public Class ArkuszTests
                 Otworz_Plik("dostawa.xlsx")
                 Assert.False(Form31.Button_Zapisz.Enabled)
                 Kliknij("Column_CheckBox", -1)
-                Assert.Equal(5, x.GetChecked_Dictionary.Count)
+                Assert.Equal(5, JKDGV_Towary.GetChecked_Dictionary.Count)
                 Assert.True(Form31.Button_Zapisz.Enabled And Form31.Button_WykonajDzialania.Enabled)
                 Form31.TextBox2.Text = "tow3"
                 Assert.Equal(1, Form31.DGV_Towary.Rows.Count)
-                Assert.Equal(Wiersze()(2).GUID, x.GetChecked_Dictionary.Values.Single.Column_Guid_Value)
+                Assert.Equal(Wiersze()(2).GUID, JKDGV_Towary.GetChecked_Dictionary.Values.Single.Column_Guid_Value)
                 Form31.Button_Towary_FiltrujKasuj.PerformClick()
                 Assert.Equal(5, Form31.DGV_Towary.Rows.Count)
                 Kliknij("Column_CheckBox", 0)
                 Form31.Button_Odswiez.PerformClick()
-                Assert.Equal(Wiersze().Skip(1).Select(Function(w) w.GUID), x.GetChecked_Dictionary.Values.Select(Function(v) v.Column_Guid_Value))
+                Assert.Equal(Wiersze().Skip(1).Select(Function(w) w.GUID), JKDGV_Towary.GetChecked_Dictionary.Values.Select(Function(v) v.Column_Guid_Value))
                 Kliknij("Column_CheckBox", -1)
                 Kliknij("Column_CheckBox", -1)
-                Assert.Empty(x.GetChecked_Dictionary)
+                Assert.Empty(JKDGV_Towary.GetChecked_Dictionary)
                 Assert.False(Form31.Button_WykonajDzialania.Enabled)
                 ' An edited cell lands in the row object.
                 Form31.DGV_Towary.Rows(1).Cells("Atr1_Wartosc").Value = "L-XYZ"
