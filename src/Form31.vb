@@ -849,25 +849,25 @@ Public Class Form31
 
         Dim Towary_DataView As New DataView(Towary)
 
-        Dim Max_Dokument As String = "ZZZZZZZZZZZZZZZZ"
-        Dim Min_Dokument As String = ""
+        Dim Min_Dokument As String = "ZZZZZZZZZZZZZZZZ"
+        Dim Max_Dokument As String = ""
 
         For _ix As Integer = 0 To _pTowary.Pozycje_Obiekt_Wlasny.Length - 1
-            ' After this loop Max_Dokument holds the smallest delivery document number and
-            ' Min_Dokument the largest, compared as plain strings. For "A/2" and "A/5" they end up
-            ' as "A/2" and "A/5". The filter below is written with that order.
-            If Max_Dokument > _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy Then
-                Max_Dokument = _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy
-            End If
-            If Min_Dokument < _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy Then
+            ' After this loop Min_Dokument holds the smallest delivery document number and
+            ' Max_Dokument the largest, compared as plain strings. For "A/2" and "A/5" they end up
+            ' as "A/2" and "A/5". The filter below loads the documents between the two.
+            If Min_Dokument > _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy Then
                 Min_Dokument = _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy
+            End If
+            If Max_Dokument < _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy Then
+                Max_Dokument = _pTowary.Pozycje_Obiekt_Wlasny(_ix).Dokument_Dostawy
             End If
         Next
 
 
         ' Only documents outside the buffer (Trn_Bufor = 0) inside that string range are loaded.
         ' The date is copied later only on an exact number match.
-        Dim atr_trn As DataTable = Tabela_Select("Trn_DataDok, Trn_NumerPelny", "cdn.TraNag", " Trn_Bufor = 0  and (trn_numerpelny >= '" & ("" & Max_Dokument).Replace("'", "''") & "' and trn_numerpelny <= '" & ("" & Min_Dokument).Replace("'", "''") & "' ) ")
+        Dim atr_trn As DataTable = Tabela_Select("Trn_DataDok, Trn_NumerPelny", "cdn.TraNag", " Trn_Bufor = 0  and (trn_numerpelny >= '" & ("" & Min_Dokument).Replace("'", "''") & "' and trn_numerpelny <= '" & ("" & Max_Dokument).Replace("'", "''") & "' ) ")
         Dim atr_trn_DataView As New DataView(atr_trn)
         atr_trn_DataView.Sort = "Trn_NumerPelny"
 
