@@ -294,44 +294,44 @@ Public Class Form31
                         TSL_Status.Text = "( " & (_Ktory + 1) & " z " & _dict_Checked.Count & " ) Zapisuję towar: " & ___Pozycja_Obiekt_Wlasny_Class.KodTowaru
 
                         'Rozchód wewnętrzny
-                        Dim _mag_Zds_rwe_dok_Pozycja As CDNHlmn.ElementHaMag = _mag_doc.Elementy.AddNew()
-                        _mag_Zds_rwe_dok_Pozycja.IloscJM = ___Pozycja_Obiekt_Wlasny_Class.Ilosc
-                        _mag_Zds_rwe_dok_Pozycja.TowarKod = ___Pozycja_Obiekt_Wlasny_Class.KodTowaru
-                        _mag_Zds_rwe_dok_Pozycja.JM = ___Pozycja_Obiekt_Wlasny_Class.JM
+                        Dim _mag_rwe_dok_Pozycja As CDNHlmn.ElementHaMag = _mag_doc.Elementy.AddNew()
+                        _mag_rwe_dok_Pozycja.IloscJM = ___Pozycja_Obiekt_Wlasny_Class.Ilosc
+                        _mag_rwe_dok_Pozycja.TowarKod = ___Pozycja_Obiekt_Wlasny_Class.KodTowaru
+                        _mag_rwe_dok_Pozycja.JM = ___Pozycja_Obiekt_Wlasny_Class.JM
                         ' CDec throws on a purchase price that is not numeric, which ends the run
                         ' through the outer Catch. The receipt element copies this converted
                         ' price, so both sides carry the same price.
-                        _mag_Zds_rwe_dok_Pozycja.CenaWWD = CDec(___Pozycja_Obiekt_Wlasny_Class.Cena_Zakupu)
+                        _mag_rwe_dok_Pozycja.CenaWWD = CDec(___Pozycja_Obiekt_Wlasny_Class.Cena_Zakupu)
 
                         Dim _dostawa As CDNHlmn.DostawaElemClass
                         'Dodaję Dokumt dostawy (tu PW - do dokumentu RW)
                         If ___Pozycja_Obiekt_Wlasny_Class.TsD_TrSIdDost <> 0 Then
-                            If _mag_Zds_rwe_dok_Pozycja.CzyMoznaDostawy <> 0 Then
-                                _mag_Zds_rwe_dok_Pozycja.UstawDostawy()
+                            If _mag_rwe_dok_Pozycja.CzyMoznaDostawy <> 0 Then
+                                _mag_rwe_dok_Pozycja.UstawDostawy()
                                 ' The delivery is chosen by its ID. This is a numeric filter, so
                                 ' the value is not quoted.
-                                _dostawa = _mag_Zds_rwe_dok_Pozycja.Dostawy.Item(" TsD_TrSIdDost = " & ___Pozycja_Obiekt_Wlasny_Class.TsD_TrSIdDost)
+                                _dostawa = _mag_rwe_dok_Pozycja.Dostawy.Item(" TsD_TrSIdDost = " & ___Pozycja_Obiekt_Wlasny_Class.TsD_TrSIdDost)
                                 _dostawa.Ilosc = ___Pozycja_Obiekt_Wlasny_Class.Ilosc
-                                _mag_Zds_rwe_dok_Pozycja.UsunDostawy()
+                                _mag_rwe_dok_Pozycja.UsunDostawy()
                             End If
                         End If
 
                         'przychód wewnętrzny
 
-                        Dim _mag_rwe_dok_Pozycja As CDNHlmn.ElementHaMag = _mag_Zds_doc.Elementy.AddNew()
-                        _mag_rwe_dok_Pozycja.TowarKod = ___Pozycja_Obiekt_Wlasny_Class.KodTowaru
-                        _mag_rwe_dok_Pozycja.IloscJM = ___Pozycja_Obiekt_Wlasny_Class.Ilosc
-                        _mag_rwe_dok_Pozycja.JM = ___Pozycja_Obiekt_Wlasny_Class.JM
+                        Dim _mag_pwe_dok_Pozycja As CDNHlmn.ElementHaMag = _mag_Zds_doc.Elementy.AddNew()
+                        _mag_pwe_dok_Pozycja.TowarKod = ___Pozycja_Obiekt_Wlasny_Class.KodTowaru
+                        _mag_pwe_dok_Pozycja.IloscJM = ___Pozycja_Obiekt_Wlasny_Class.Ilosc
+                        _mag_pwe_dok_Pozycja.JM = ___Pozycja_Obiekt_Wlasny_Class.JM
                         ' The receipt element copies the price already set on the issue element.
-                        _mag_rwe_dok_Pozycja.CenaWWD = _mag_Zds_rwe_dok_Pozycja.CenaWWD
+                        _mag_pwe_dok_Pozycja.CenaWWD = _mag_rwe_dok_Pozycja.CenaWWD
 
 
-                        If _mag_rwe_dok_Pozycja.CzyMoznaDostawy <> 0 Then
-                            _mag_rwe_dok_Pozycja.UstawDostawy()
+                        If _mag_pwe_dok_Pozycja.CzyMoznaDostawy <> 0 Then
+                            _mag_pwe_dok_Pozycja.UstawDostawy()
                             Dim _dost As CDNHlmn.DostawaElemClass
-                            _dost = _mag_rwe_dok_Pozycja.Dostawy.AddNew
+                            _dost = _mag_pwe_dok_Pozycja.Dostawy.AddNew
 
-                            Dim _ix_Col_Name_Text As Object
+                            Dim _Cecha_DeAId As Object
 
                             For _ix_Col_Name As Integer = 1 To 10
 
@@ -340,16 +340,16 @@ Public Class Form31
                                 ' Atr*_Wartosc / Atr*_Format fields on the row class, breaks this
                                 ' only at run time. A value of 0 or less means the slot has no
                                 ' feature defined, so it is skipped.
-                                _ix_Col_Name_Text = _dost.GetType.GetProperty("Cecha" & _ix_Col_Name & "_DeAId").GetValue(_dost, Nothing)
+                                _Cecha_DeAId = _dost.GetType.GetProperty("Cecha" & _ix_Col_Name & "_DeAId").GetValue(_dost, Nothing)
 
-                                If _ix_Col_Name_Text > 0 Then
+                                If _Cecha_DeAId > 0 Then
 
                                     For _ix_Col_Name_Atr As Integer = 1 To 10
                                         ' Values are matched by attribute definition ID, not by
                                         ' column position. If Cecha2_DeAId is 57 and Atr4_ID is
                                         ' 57, then Atr4_Wartosc goes into Cecha2. An item whose
                                         ' slot ID matches no Atr column keeps that feature empty.
-                                        If _ix_Col_Name_Text = ___Pozycja_Obiekt_Wlasny_Class.GetType.GetField("Atr" & _ix_Col_Name_Atr & "_ID").GetValue(___Pozycja_Obiekt_Wlasny_Class) Then
+                                        If _Cecha_DeAId = ___Pozycja_Obiekt_Wlasny_Class.GetType.GetField("Atr" & _ix_Col_Name_Atr & "_ID").GetValue(___Pozycja_Obiekt_Wlasny_Class) Then
                                             Dim _atr_War As Object = ___Pozycja_Obiekt_Wlasny_Class.GetType.GetField("Atr" & _ix_Col_Name_Atr & "_Wartosc").GetValue(___Pozycja_Obiekt_Wlasny_Class)
                                             Dim _formatATR As Object = ___Pozycja_Obiekt_Wlasny_Class.GetType.GetField("Atr" & _ix_Col_Name_Atr & "_Format").GetValue(___Pozycja_Obiekt_Wlasny_Class)
 
@@ -439,7 +439,7 @@ Public Class Form31
                                 End If
 
                             Next
-                            _mag_rwe_dok_Pozycja.UsunDostawy()
+                            _mag_pwe_dok_Pozycja.UsunDostawy()
                         End If
 
                         For _ix_Col_Name As Integer = 1 To 10
@@ -454,7 +454,7 @@ Public Class Form31
 
                                 If _Atr_ID <> 0 Then
                                     Dim _Atr_Wartosc As Object = ___Pozycja_Obiekt_Wlasny_Class.GetType.GetField("Atr" & _ix_Col_Name & "_Wartosc").GetValue(___Pozycja_Obiekt_Wlasny_Class)
-                                    Dim _Atr As CDNHlmn.ElementAtrybutClass = _mag_rwe_dok_Pozycja.Atrybuty.AddNew()
+                                    Dim _Atr As CDNHlmn.ElementAtrybutClass = _mag_pwe_dok_Pozycja.Atrybuty.AddNew()
 
                                     _Atr.DeAId = _Atr_ID
 
