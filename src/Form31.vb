@@ -211,8 +211,6 @@ Public Class Form31
                     Dim _mag_doc As CDNHlmn.DokumentHaMag = _mag.AddNew
                     Dim _mag_Zds_doc As CDNHlmn.DokumentHaMag = _mag_Zds.AddNew
 
-                    Dim _Magazyn_Poprzedni As String = ""
-
                     Dim _il_pozycji As Integer = 0
                     ' The setting is stored as text and converted to Integer on assignment. A
                     ' non-numeric value throws before any document is made, and the Catch reports
@@ -405,7 +403,7 @@ Public Class Form31
                                                 End Select
                                             ElseIf _formatATR = 4 Then
                                                 'data .... 4 Data
-                                                If ("" & _atr_War).ToString.Trim <> "" Then
+                                                If ("" & _atr_War).Trim <> "" Then
                                                     _atr_War = JK_Data_Parse(_atr_War)
                                                     Select Case _ix_Col_Name
                                                         Case 1
@@ -470,7 +468,7 @@ Public Class Form31
                                         'zwykły tekst zawsze do cechy TEKST 
 
                                     ElseIf _format = 2 Then 'lista kodowana > LKO... (numeric)
-                                        _Atr.Wartosc = ("" & _Atr_Wartosc).ToString.Replace(",", ".")
+                                        _Atr.Wartosc = ("" & _Atr_Wartosc).Replace(",", ".")
                                     ElseIf _format = 4 Then
                                         'data .... 4 Data
                                         _Atr.Wartosc = Format("" & _Atr_Wartosc, "yyyy-MM-dd")
@@ -835,9 +833,7 @@ Public Class Form31
 
         ' Search terms are upper-cased with spaces removed, so the default "Twr_Kod=KodTowaru"
         ' matches "TWR_KOD=KODTOWARU" below. Any other term is ignored.
-        Dim _Kolejnosc_Szukania As String() = ("" & Rejestr_Odczytaj("Pola do oszukania towaru w Optimie")).ToString.Replace(" ", "").Trim.ToUpper.Split(";")
-        Dim _sql_Where_Grupy As New Text.StringBuilder
-        _sql_Where_Grupy.Append("1=0")
+        Dim _Kolejnosc_Szukania As String() = ("" & Rejestr_Odczytaj("Pola do oszukania towaru w Optimie")).Replace(" ", "").Trim.ToUpper.Split(";")
         Dim _sql_Where As New Text.StringBuilder
         Dim _sql_Display As New Text.StringBuilder
 

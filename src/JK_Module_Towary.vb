@@ -59,11 +59,8 @@ Public Module JK_Module_Towary
         ''' Returns Nothing when no element has the given GUID.
         ''' </summary>
         Public Function Oddaj_Pozycja_Obiekt_Wlasny_By_GUID(GUID As Guid) As Pozycja_Obiekt_Wlasny_Class
-            Dim zwrot As Pozycja_Obiekt_Wlasny_Class = Nothing
             If IsNothing(Pozycje_Obiekt_Wlasny) Then ReDim Preserve Pozycje_Obiekt_Wlasny(-1)
-            Dim x As Pozycja_Obiekt_Wlasny_Class = Array.Find(Pozycje_Obiekt_Wlasny, Function(s) s.GUID = GUID)
-            zwrot = x
-            Return zwrot
+            Return Array.Find(Pozycje_Obiekt_Wlasny, Function(s) s.GUID = GUID)
         End Function
         ''' <summary>
         ''' Returns the index of the first element with the given GUID, or -1 when there is none.
@@ -281,8 +278,6 @@ Public Module JK_Module_Towary
 
                 Dim _Dictionary As New Dictionary(Of String, String)
 
-                Dim Kolejnosc_Kolumn As String = ""
-
                 ' The whole list is upper-cased, so both the headers and the field tags are upper
                 ' case. That is why every Select Case label below is upper case or ends in
                 ' .ToUpper.
@@ -323,7 +318,7 @@ Public Module JK_Module_Towary
                                 _Dictionary.TryGetValue(column.ColumnName.ToUpper, _kolumna_SQL_Rejestr_Nazwa)
                                 ' Concatenating with "" turns an empty (DBNull) cell into an empty
                                 ' string before Trim.
-                                wart_temp = (row.Item(column.ColumnName) & "").ToString.Trim
+                                wart_temp = (row.Item(column.ColumnName) & "").Trim
                                 Select Case _kolumna_SQL_Rejestr_Nazwa.ToUpper
                                     Case "KOD"
                                         ___Pozycja_Obiekt_Wlasny_Class.KodTowaru = wart_temp
@@ -476,9 +471,8 @@ Public Module JK_Module_Towary
             JK_CheckBox.Name = "JK_CheckBox_Atr_" & _Atr_LP
             JK_CheckBox.Size = New System.Drawing.Size(319, 24)
             JK_CheckBox.Location = New System.Drawing.Point(15, Wol_Y)
-            Dim _CheckBox_Atr As JK_Bibliotekax_4.JK_CheckBox = JK_CheckBox
-            Form31.Panel1.Controls.Add(_CheckBox_Atr)
-            AddHandler _CheckBox_Atr.LostFocus_CheckBox, AddressOf Zapisz_Ustawienia
+            Form31.Panel1.Controls.Add(JK_CheckBox)
+            AddHandler JK_CheckBox.LostFocus_CheckBox, AddressOf Zapisz_Ustawienia
             Wol_Y = Form31.Panel1.Controls(Form31.Panel1.Controls.Count - 1).Location.Y + Form31.Panel1.Controls(Form31.Panel1.Controls.Count - 1).Height + 3
             Dim __DeA_Format = __DataTable.Rows(0).Item("DeA_Format")
             ' Formats 1 and 2 get a text box, 3 a list of the attribute's defined values, and 4 a
@@ -497,9 +491,8 @@ Public Module JK_Module_Towary
                 JK_TextBox.Name = "JK_Atr_Wartosc_" & _Atr_LP
                 JK_TextBox.Size = New System.Drawing.Size(291, 26)
                 JK_TextBox.Location = New System.Drawing.Point(43, Wol_Y)
-                Dim _Kontrolka As JK_Bibliotekax_4.JK_TextBox = JK_TextBox
-                Form31.Panel1.Controls.Add(_Kontrolka)
-                AddHandler _Kontrolka.LostFocus_TextBox, AddressOf Zapisz_Ustawienia
+                Form31.Panel1.Controls.Add(JK_TextBox)
+                AddHandler JK_TextBox.LostFocus_TextBox, AddressOf Zapisz_Ustawienia
 
             ElseIf __DeA_Format = 3 Then
 
@@ -519,9 +512,8 @@ Public Module JK_Module_Towary
                 ' The list shows DAE_Wartosc and carries DAE_DAEId as its value. Only elements of
                 ' this attribute's definition are loaded.
                 JK_ComboBox.DataSource = Tabela_Select("DAE_DAEId, DAE_Wartosc", "cdn.DefAtrElem", " DAE_DeAId = " & __DataTable.Rows(0).Item("DeA_DeAId"))
-                Dim _Kontrolka As JK_Bibliotekax_4.JK_ComboBox = JK_ComboBox
-                Form31.Panel1.Controls.Add(_Kontrolka)
-                AddHandler _Kontrolka.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
+                Form31.Panel1.Controls.Add(JK_ComboBox)
+                AddHandler JK_ComboBox.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
             ElseIf __DeA_Format = 4 Then
 
                 Dim JK_DateTime As New JK_Bibliotekax_4.JK_DateTime
@@ -536,9 +528,8 @@ Public Module JK_Module_Towary
                 ' The picker starts at today's date and shows no time part.
                 JK_DateTime.Value = Now
                 JK_DateTime.Pokaz_Czas = False
-                Dim _Kontrolka As JK_Bibliotekax_4.JK_DateTime = JK_DateTime
-                Form31.Panel1.Controls.Add(_Kontrolka)
-                AddHandler _Kontrolka.LostFocus, AddressOf Zapisz_Ustawienia
+                Form31.Panel1.Controls.Add(JK_DateTime)
+                AddHandler JK_DateTime.LostFocus, AddressOf Zapisz_Ustawienia
             End If
 
         End If
@@ -550,7 +541,6 @@ Public Module JK_Module_Towary
     ''' </summary>
     Public Sub Ustaw_Dzialania_Pozostale()
         Dim KOD As String = ""
-        Dim JestCosDoKopiowaniaZakres As Boolean = False
 
         Dim JestCosDoKopiowania As Boolean = False
         For Each kol As JK_Bibliotekax_4.JKDGV_Class.Kolumny_Class.Kolumna_Class In JKDGV_Towary_Kolumny_Class.Kolumny
@@ -584,9 +574,8 @@ Public Module JK_Module_Towary
             JK_CheckBox.Name = "JK_CheckBox_KopiujDane"
             JK_CheckBox.Size = New System.Drawing.Size(319, 24)
             JK_CheckBox.Location = New System.Drawing.Point(15, Wol_Y)
-            Dim _CheckBox_Kopiuj As JK_Bibliotekax_4.JK_CheckBox = JK_CheckBox
-            Form31.Panel1.Controls.Add(_CheckBox_Kopiuj)
-            AddHandler _CheckBox_Kopiuj.LostFocus_CheckBox, AddressOf Zapisz_Ustawienia
+            Form31.Panel1.Controls.Add(JK_CheckBox)
+            AddHandler JK_CheckBox.LostFocus_CheckBox, AddressOf Zapisz_Ustawienia
 
             ' The result has one row per offered column: __Kod holds the header text and __Alias
             ' the column alias.
@@ -607,9 +596,8 @@ Public Module JK_Module_Towary
             JK_ComboBox.DisplayMember = "__Kod"
             JK_ComboBox.ValueMember = "__Alias"
             JK_ComboBox.DataSource = DataTable_Kolumny
-            Dim _ComboBox_Z As JK_Bibliotekax_4.JK_ComboBox = JK_ComboBox
-            Form31.Panel1.Controls.Add(_ComboBox_Z)
-            AddHandler _ComboBox_Z.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
+            Form31.Panel1.Controls.Add(JK_ComboBox)
+            AddHandler JK_ComboBox.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
 
             Wol_Y = Form31.Panel1.Controls(Form31.Panel1.Controls.Count - 1).Location.Y + Form31.Panel1.Controls(Form31.Panel1.Controls.Count - 1).Height + 3
             Dim JK_ComboBox_2 As New JK_Bibliotekax_4.JK_ComboBox
@@ -626,9 +614,8 @@ Public Module JK_Module_Towary
             JK_ComboBox_2.ValueMember = "__Alias"
             ' Both pickers are bound to the same DataTable instance.
             JK_ComboBox_2.DataSource = DataTable_Kolumny
-            Dim _ComboBox_Do As JK_Bibliotekax_4.JK_ComboBox = JK_ComboBox_2
-            Form31.Panel1.Controls.Add(_ComboBox_Do)
-            AddHandler _ComboBox_Do.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
+            Form31.Panel1.Controls.Add(JK_ComboBox_2)
+            AddHandler JK_ComboBox_2.LostFocus_ComboBox, AddressOf Zapisz_Ustawienia
 
 
         End If
@@ -721,7 +708,7 @@ Public Module JK_Module_Towary
             ' The pair maps an Excel header equal to the attribute code onto the tag "AtrN_Nazwa".
             ' Wczytaj___XLS then stores that column's cells in AtrN_Wartosc. Example: code "KOLOR"
             ' at position 3 gives "^KOLOR~Atr3_Nazwa".
-            Return ("^" & _Atr_Kod & "~Atr" & CStr(_Atr_LP) & "_Nazwa")
+            Return ("^" & _Atr_Kod & "~Atr" & _Atr_LP & "_Nazwa")
         Else
             ' Returns Nothing, which adds nothing when concatenated in Wczytaj_XLS. An unknown
             ' attribute code therefore adds no column mapping, and its grid columns are left as
