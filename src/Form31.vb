@@ -763,7 +763,7 @@ Public Class Form31
         Button_Zapisz.Text = "Rozpocznij import"
         Button_Zapisz.Enabled = False
 
-        Dim TextEncoding_temp As System.Text.Encoding = System.Text.Encoding.GetEncoding(65001)
+        Dim TextEncoding_temp As System.Text.Encoding = System.Text.Encoding.UTF8
 
         Dim fileakcept As String = "Plik XML|*.xml"
         Dim DomyslnePliki As String = "*.xml"
