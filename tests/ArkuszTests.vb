@@ -1,4 +1,4 @@
-' Job 2 and the grid of job 3: a delivery sheet lands in the grid, matched to the ERP's goods.
+' Opening a delivery sheet and the grid: the sheet lands in the grid, matched to the ERP's goods.
 <Collection("Program")>
 Public Class ArkuszTests
 

@@ -1,4 +1,4 @@
-' Job 7: RW/PW pairs for the ticked rows through the ERP's stand-in, within the demo licence.
+' Generating documents: RW/PW pairs for the ticked rows through the ERP's stand-in, within the demo licence.
 <Collection("Program")>
 Public Class DokumentyTests
 

@@ -1,4 +1,4 @@
-' Jobs 4 to 6: the action panel on the ticked rows, clearing it, and its values kept per company.
+' The action panel on the ticked rows, clearing it, and its values kept per company.
 <Collection("Program")>
 Public Class DzialaniaTests
 

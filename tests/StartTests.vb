@@ -1,4 +1,4 @@
-' Job 1: the window opens on the first company with the action panel and the grid's columns; the
+' The start: the window opens on the first company with the action panel and the grid's columns; the
 ' settings window changes what the next start shows.
 <Collection("Program")>
 Public Class StartTests
